@@ -249,6 +249,8 @@ Public Class Form1
         End If
 
         If HideMouse = True Then Cursor.Hide()
+        ' Mono's X11 driver implements Cursor.Hide as nothing; a blank cursor hides the pointer there.
+        If HideMouse = True Then Me.Cursor = New Cursor(GetType(Form1), "Blank.cur")
 
         'Enabled Sound
         bs.BASS_Init(1, 44100, Bass.Bass_Device.Device_Default, Me.Handle.ToInt32, 0)
@@ -265,7 +267,8 @@ Public Class Form1
         Do 'A little loop so we can switch video files
             'Checking for no video and having to open it
             If LCase(Filename.ToString) Like "*.mng" = False Then
-                openfile.ShowDialog()
+                ' A cancelled dialog keeps the last file chosen; none is chosen then.
+                If openfile.ShowDialog() <> DialogResult.OK Then openfile.FileName = ""
                 Filename = openfile.FileName
             End If
 
@@ -366,6 +369,7 @@ EndVideo:
             'Close at the end when fullscreen
             If VideoComplete() = 1 And FullsScreen = True Then
                 Me.Close()
+                g.ReleaseHdc(hdc)
                 Exit Sub
             End If
             TimerCountSecs.Enabled = False

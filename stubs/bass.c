@@ -1,0 +1,59 @@
+/* Stand-in for the BASS audio library (bass.dll), which no registry serves here and which would
+   need a sound device. It keeps the state of each stream that BASS_StreamCreateFile opens and,
+   since nothing plays it, writes each change of that state as one line on standard error. */
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+
+typedef unsigned int DWORD;
+typedef unsigned long long QWORD;
+typedef int BOOL;
+
+enum { STOPPED, PLAYING, PAUSED };
+
+static struct stream { char *file; int state; } *streams;
+static DWORD count;
+
+static struct stream *find(DWORD handle)
+{
+    return handle >= 1 && handle <= count ? &streams[handle - 1] : NULL;
+}
+
+static BOOL change(DWORD handle, int state, const char *what)
+{
+    struct stream *s = find(handle);
+    if (!s) return 0;
+    if (s->state != state || state == PLAYING) fprintf(stderr, "bass: %s: %s\n", s->file, what);
+    s->state = state;
+    return 1;
+}
+
+BOOL BASS_Init(int device, DWORD freq, DWORD flags, void *win, void *dsguid) { return 1; }
+
+BOOL BASS_SetConfig(DWORD option, DWORD value) { return 1; }
+
+DWORD BASS_StreamCreateFile(BOOL mem, const char *file, QWORD offset, QWORD length, DWORD flags)
+{
+    FILE *f = fopen(file, "rb");
+    if (!f) return 0;
+    fclose(f);
+    streams = realloc(streams, (count + 1) * sizeof *streams);
+    streams[count].file = strdup(file);
+    streams[count].state = STOPPED;
+    return ++count;
+}
+
+BOOL BASS_ChannelPlay(DWORD handle, BOOL restart)
+{
+    struct stream *s = find(handle);
+    if (s && !restart && s->state == PLAYING) return 1;
+    return change(handle, PLAYING, restart ? "playing from the start" : "resumed");
+}
+
+BOOL BASS_ChannelPause(DWORD handle)
+{
+    struct stream *s = find(handle);
+    return s && s->state == PLAYING && change(handle, PAUSED, "paused");
+}
+
+BOOL BASS_ChannelStop(DWORD handle) { return change(handle, STOPPED, "stopped"); }
