@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' MNG playback through libmng: the clip is read into libmng, which composes each frame on a BGRA
 ''' canvas and asks for a timer between frames; DrawNewFrame advances when that timer is due and
@@ -44,7 +42,6 @@ Module Functions
     Private callbacks As New List(Of [Delegate])
     Private videoFile As String
     Private stream As IO.FileStream
-    Private canvas As Byte()
     Private canvasPin As GCHandle
     Private frame As Bitmap
     ' Square until a clip's header is read, so that an aspect can be taken with no clip open.
@@ -96,8 +93,7 @@ Module Functions
 
     Private Function NewCanvas(ByVal h As IntPtr, ByVal width As Integer, ByVal height As Integer) As Boolean
         If canvasPin.IsAllocated Then frame.Dispose() : canvasPin.Free()
-        canvas = New Byte(width * height * 4 - 1) {}
-        canvasPin = GCHandle.Alloc(canvas, GCHandleType.Pinned)
+        canvasPin = GCHandle.Alloc(New Byte(width * height * 4 - 1) {}, GCHandleType.Pinned)
         frame = New Bitmap(width, height, width * 4, Imaging.PixelFormat.Format32bppPArgb, canvasPin.AddrOfPinnedObject())
         videoSize = New Size(width, height)
         Return True

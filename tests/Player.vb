@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Runs the player as its users start it, through Form1.Main, and drives it from inside: a timer
 ''' ticks within the player's own loops, and each tick runs the steps in turn for as long as they
@@ -137,10 +135,10 @@ Module Player
         ' XFixesCursorImage: x, y, width, height, xhot, yhot (16 bits each), serial, then the ARGB
         ' pixels, one unsigned long each.
         Dim image = XFixesGetCursorImage(XOpenDisplay(IntPtr.Zero))
-        Dim pixels = Runtime.InteropServices.Marshal.ReadIntPtr(image, 24)
+        Dim pixels = Marshal.ReadIntPtr(image, 24)
         Dim count = 0
-        For i = 0 To Runtime.InteropServices.Marshal.ReadInt16(image, 4) * Runtime.InteropServices.Marshal.ReadInt16(image, 6) - 1
-            If Runtime.InteropServices.Marshal.ReadInt64(pixels, i * 8) >> 24 <> 0 Then count += 1
+        For i = 0 To Marshal.ReadInt16(image, 4) * Marshal.ReadInt16(image, 6) - 1
+            If Marshal.ReadInt64(pixels, i * 8) >> 24 <> 0 Then count += 1
         Next
         Return count
     End Function

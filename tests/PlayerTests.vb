@@ -1,6 +1,3 @@
-Imports System.Text.RegularExpressions
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' The jobs of ../shared/JOBS.md, each through Form1.Main as the program starts.
 ''' </summary>
@@ -144,13 +141,13 @@ Public Class PlayerTests
     ''' </summary>
     Private Function Drop(ByVal f As Form1, ByVal ParamArray files() As String) As Boolean
         Dim names = Text.Encoding.Unicode.GetBytes(String.Join(vbNullChar, files) & vbNullChar & vbNullChar)
-        Dim block = Runtime.InteropServices.Marshal.AllocHGlobal(20 + names.Length)
-        Runtime.InteropServices.Marshal.Copy(BitConverter.GetBytes(20), 0, block, 4)
-        Runtime.InteropServices.Marshal.Copy(New Byte(11) {}, 0, block + 4, 12)
-        Runtime.InteropServices.Marshal.Copy(BitConverter.GetBytes(1), 0, block + 16, 4)
-        Runtime.InteropServices.Marshal.Copy(names, 0, block + 20, names.Length)
+        Dim block = Marshal.AllocHGlobal(20 + names.Length)
+        Marshal.Copy(BitConverter.GetBytes(20), 0, block, 4)
+        Marshal.Copy(New Byte(11) {}, 0, block + 4, 12)
+        Marshal.Copy(BitConverter.GetBytes(1), 0, block + 16, 4)
+        Marshal.Copy(names, 0, block + 20, names.Length)
         Assert.True(f.PreFilterMessage(Message.Create(f.Handle, Form1.WM_DROPFILES, block, IntPtr.Zero)))
-        Runtime.InteropServices.Marshal.FreeHGlobal(block)
+        Marshal.FreeHGlobal(block)
         Return True
     End Function
 
