@@ -5,39 +5,41 @@ Public Class FunctionsTests
 
     <Fact>
     Public Sub PlaysFramesAtTheirDelaysHoldsWhilePausedAndCompletes()
+        Dim shown As New List(Of Integer), states As New List(Of Integer), size As Size
         Using frame As New Bitmap(32, 18), g As Graphics = Graphics.FromImage(frame)
             Dim hdc = g.GetHdc()
-            ' The colour drawn at the centre after n ms of drawing every 10 ms.
-            Dim drawFor = Function(ms As Integer)
+            ' Draws every 10 ms for ms, then notes the colour at the centre.
+            Dim drawFor = Sub(ms As Integer)
                               Dim start = Environment.TickCount
                               Do
                                   DrawNewFrame(hdc, 32, 18, 0)
                                   Threading.Thread.Sleep(10)
                               Loop While Environment.TickCount - start < ms
                               g.ReleaseHdc(hdc)
-                              Dim c = frame.GetPixel(16, 9).ToArgb()
+                              shown.Add(frame.GetPixel(16, 9).ToArgb())
                               hdc = g.GetHdc()
-                              Return c
-                          End Function
+                          End Sub
 
             InitializeVideoPlayer()
             OpenVideo(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "clips", "wide.mng"), hdc, False)
-            Assert.Equal(New Size(64, 36), GetVideoSize())
-            Assert.Equal(0, IsPlaying())
+            size = GetVideoSize()
+            states.Add(IsPlaying())
             StartVideo()
-            Assert.Equal(Color.Red.ToArgb(), drawFor(150))
-            Assert.Equal(Color.Lime.ToArgb(), drawFor(300))
+            drawFor(150)
+            drawFor(300)
             PauseVideo()
-            Assert.Equal(Color.Lime.ToArgb(), drawFor(500))
-            Assert.Equal(0, VideoComplete())
+            drawFor(500)
+            states.Add(VideoComplete())
             PlayVideo()
-            Assert.Equal(Color.Blue.ToArgb(), drawFor(400))
-            Assert.Equal(1, VideoComplete())
-            Assert.Equal(1, IsPlaying())
+            drawFor(400)
+            states.AddRange({VideoComplete(), IsPlaying()})
             StopVideo()
-            Assert.Equal(0, IsPlaying())
+            states.Add(IsPlaying())
             g.ReleaseHdc(hdc)
         End Using
+        Assert.Equal(New Size(64, 36), size)
+        Assert.Equal({Color.Red.ToArgb(), Color.Lime.ToArgb(), Color.Lime.ToArgb(), Color.Blue.ToArgb()}, shown)
+        Assert.Equal({0, 0, 1, 1, 0}, states)
     End Sub
 
 End Class
