@@ -19,11 +19,10 @@ static struct stream *find(DWORD handle)
     return handle >= 1 && handle <= count ? &streams[handle - 1] : NULL;
 }
 
-static BOOL change(DWORD handle, int state, const char *what)
+static BOOL change(struct stream *s, int state, const char *what)
 {
-    struct stream *s = find(handle);
     if (!s) return 0;
-    if (s->state != state || state == PLAYING) fprintf(stderr, "bass: %s: %s\n", s->file, what);
+    if (what) fprintf(stderr, "bass: %s: %s\n", s->file, what);
     s->state = state;
     return 1;
 }
@@ -46,14 +45,17 @@ DWORD BASS_StreamCreateFile(BOOL mem, const char *file, QWORD offset, QWORD leng
 BOOL BASS_ChannelPlay(DWORD handle, BOOL restart)
 {
     struct stream *s = find(handle);
-    if (s && !restart && s->state == PLAYING) return 1;
-    return change(handle, PLAYING, restart ? "playing from the start" : "resumed");
+    return change(s, PLAYING, restart ? "playing from the start" : s && s->state != PLAYING ? "resumed" : NULL);
 }
 
 BOOL BASS_ChannelPause(DWORD handle)
 {
     struct stream *s = find(handle);
-    return s && s->state == PLAYING && change(handle, PAUSED, "paused");
+    return s && s->state == PLAYING && change(s, PAUSED, "paused");
 }
 
-BOOL BASS_ChannelStop(DWORD handle) { return change(handle, STOPPED, "stopped"); }
+BOOL BASS_ChannelStop(DWORD handle)
+{
+    struct stream *s = find(handle);
+    return change(s, STOPPED, s && s->state != STOPPED ? "stopped" : NULL);
+}

@@ -57,7 +57,7 @@ Module Player
                 timedOut = Environment.TickCount - since > 10000
                 If done = steps.Length Or failure IsNot Nothing Or timedOut Then
                     timer.Stop()
-                    If Dialog() IsNot Nothing Then Dialog().Close()
+                    Dialog()?.Close()
                     f.Close()
                 End If
             End Sub

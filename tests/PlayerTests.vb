@@ -131,7 +131,7 @@ Public Class PlayerTests
         Run({wide},
             Function(f) Shown(f).ToArgb() = Color.Red.ToArgb(),
             Function(f) Drop(f, notes),
-            Function(f) Playing(wide)(f),
+            Playing(wide),
             Function(f) Drop(f, notes, tall),
             Playing(tall))
     End Sub
