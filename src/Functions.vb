@@ -44,6 +44,8 @@ Module Functions
     Private stream As IO.FileStream
     Private canvasPin As GCHandle
     Private frame As Bitmap
+    ' Where a frame is composed before it goes to the screen; kept while the size stays.
+    Private buffer As Bitmap
     ' Square until a clip's header is read, so that an aspect can be taken with no clip open.
     Private videoSize As New Size(1, 1)
     Private status As Integer
@@ -157,7 +159,11 @@ Module Functions
         End If
         If playing And status <> MNG_NEEDTIMERWAIT Then complete = True
         If frame Is Nothing Or width < 1 Or height < 1 Then Exit Sub
-        Using buffer As New Bitmap(width, height), g As Graphics = Graphics.FromImage(buffer), screen As Graphics = Graphics.FromHdc(hdc)
+        If buffer Is Nothing OrElse buffer.Size <> New Size(width, height) Then
+            buffer?.Dispose()
+            buffer = New Bitmap(width, height)
+        End If
+        Using g As Graphics = Graphics.FromImage(buffer), screen As Graphics = Graphics.FromHdc(hdc)
             g.Clear(ColorTranslator.FromWin32(backColor))
             g.DrawImage(frame, 0, 0, width, height)
             screen.DrawImageUnscaled(buffer, 0, 0)
