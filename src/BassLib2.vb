@@ -23,6 +23,7 @@ Namespace BassLib2
         Declare Function BASS_ChannelPlay Lib "bass.dll" (ByVal handle As Integer, ByVal restart As Boolean) As Boolean
         Declare Function BASS_ChannelPause Lib "bass.dll" (ByVal handle As Integer) As Boolean
         Declare Function BASS_ChannelStop Lib "bass.dll" (ByVal handle As Integer) As Boolean
+        Declare Function BASS_StreamFree Lib "bass.dll" (ByVal handle As Integer) As Boolean
 
     End Class
 

@@ -564,8 +564,9 @@ EndVideo:
         runningtime = 0
         PicSlider.Left = 0
         Me.Text = "MNGer - MNG Player - " & Filename
-        ' Stops the old stream before its handle is replaced.
+        ' Stops and frees the old stream before its handle is replaced.
         bs.BASS_ChannelStop(gamemp3stream)
+        bs.BASS_StreamFree(gamemp3stream)
         If Playstate = Type_PlayState.Playing Then
             ' The soundtrack is the lowercased MNG path with ".mng" replaced by ".mp3";
             ' "C:\Clips\Intro.MNG" plays "c:\clips\intro.mp3". A nonzero restart flag plays from

@@ -33,6 +33,6 @@ Module Module2
     ''' <summary>
     ''' The result's high bit is set while the given key or button is held down.
     ''' </summary>
-    Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
+    Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Integer
     Public DoOpen As Boolean = False
 End Module

@@ -1,6 +1,7 @@
 /* Stand-in for the BASS audio library (bass.dll), which no registry serves here and which would
-   need a sound device. It keeps the state of each stream that BASS_StreamCreateFile opens and,
-   since nothing plays it, writes each change of that state as one line on standard error. */
+   need a sound device. It keeps each stream that BASS_StreamCreateFile opens, with its file open
+   until BASS_StreamFree, and, since nothing plays it, writes each change of its state as one line
+   on standard error. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -11,12 +12,12 @@ typedef int BOOL;
 
 enum { STOPPED, PLAYING, PAUSED };
 
-static struct stream { char *file; int state; } *streams;
+static struct stream { char *file; FILE *f; int state; } *streams;
 static DWORD count;
 
 static struct stream *find(DWORD handle)
 {
-    return handle >= 1 && handle <= count ? &streams[handle - 1] : NULL;
+    return handle >= 1 && handle <= count && streams[handle - 1].f ? &streams[handle - 1] : NULL;
 }
 
 static BOOL change(struct stream *s, int state, const char *what)
@@ -35,9 +36,9 @@ DWORD BASS_StreamCreateFile(BOOL mem, const char *file, QWORD offset, QWORD leng
 {
     FILE *f = fopen(file, "rb");
     if (!f) return 0;
-    fclose(f);
     streams = realloc(streams, (count + 1) * sizeof *streams);
     streams[count].file = strdup(file);
+    streams[count].f = f;
     streams[count].state = STOPPED;
     return ++count;
 }
@@ -58,4 +59,13 @@ BOOL BASS_ChannelStop(DWORD handle)
 {
     struct stream *s = find(handle);
     return change(s, STOPPED, s && s->state != STOPPED ? "stopped" : NULL);
+}
+
+BOOL BASS_StreamFree(DWORD handle)
+{
+    struct stream *s = find(handle);
+    if (!s) return 0;
+    fclose(s->f);
+    s->f = NULL;
+    return 1;
 }

@@ -2,7 +2,7 @@
    display that the program runs on. */
 #include <X11/Xlib.h>
 
-int GetAsyncKeyState(long vKey)
+int GetAsyncKeyState(int vKey)
 {
     static Display *display;
     Window root, child;

@@ -9,6 +9,7 @@ Module Player
     Private Declare Function dup2 Lib "libc.so.6" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
     Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
     Private Declare Function XFixesGetCursorImage Lib "libXfixes.so.3" (ByVal display As IntPtr) As IntPtr
+    Private Declare Function readlink Lib "libc.so.6" (ByVal path As String, ByVal buf() As Byte, ByVal size As IntPtr) As IntPtr
 
     ''' <summary>
     ''' A last step: the player ends by itself, with no close from the test.
@@ -141,6 +142,14 @@ Module Player
             If Marshal.ReadInt64(pixels, i * 8) >> 24 <> 0 Then count += 1
         Next
         Return count
+    End Function
+
+    ''' <summary>
+    ''' How many of this process's file descriptors are open on file.
+    ''' </summary>
+    Public Function Opened(ByVal file As String) As Integer
+        Dim buf(4095) As Byte
+        Return IO.Directory.GetFileSystemEntries("/proc/self/fd").Count(Function(fd) Text.Encoding.UTF8.GetString(buf, 0, Math.Max(0, readlink(fd, buf, New IntPtr(4096)).ToInt32())) = file)
     End Function
 
     Public Function Dialog() As Form

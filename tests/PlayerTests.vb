@@ -107,10 +107,17 @@ Public Class PlayerTests
 
     <Fact>
     Public Sub LoopsWithLoopChecked()
+        Dim soundtracks = 0
         Run({wide},
             Function(f) Shown(f).ToArgb() = Color.Red.ToArgb() AndAlso Click(f.CheckLoop, f.LblOpen.Right - f.CheckLoop.Left + 8),
             Function(f) f.CheckLoop.Checked And HasRan And Playstate = Type_PlayState.Playing,
-            Function(f) Shown(f).ToArgb() = Color.Red.ToArgb() And f.lbltime.Text.Contains("/"))
+            Function(f) Shown(f).ToArgb() = Color.Red.ToArgb() And f.lbltime.Text.Contains("/"),
+            Function(f)
+                soundtracks = Opened(IO.Path.Combine(dir, "wide.mp3"))
+                Return True
+            End Function)
+        ' Each pass frees the stream of the one before, with its file.
+        Assert.Equal(1, soundtracks)
     End Sub
 
     <Fact>
