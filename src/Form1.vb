@@ -103,9 +103,8 @@ Public Class Form1
                 ' the end, so over a button the mouse is sampled at most every other pass and a
                 ' state change is not read again by the new state's branch right away.
                 If LastKeyPressed = False Then
-                    ' Virtual key 1 is the left mouse button; the masked value is nonzero only
-                    ' while it is held.
-                    If GetAsyncKeyState(1) And &HF0000000 Then
+                    ' The masked value is nonzero only while the left mouse button is held.
+                    If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         bs.BASS_ChannelPause(gamemp3stream)
                         Playstate = Type_PlayState.Paused
                         PauseVideo()
@@ -120,7 +119,7 @@ Public Class Form1
                     Pic_Playing_StopFocus.Visible = True
                 End If
                 If LastKeyPressed = False Then
-                    If GetAsyncKeyState(1) And &HF0000000 Then
+                    If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         ' Only changes state; the frame loop then exits and the code after it
                         ' stops video and audio.
                         Playstate = Type_PlayState.Stopped
@@ -150,7 +149,7 @@ Public Class Form1
                     Pic_Stopped_PlayFocus.Visible = True
                 End If
                 If LastKeyPressed = False Then
-                    If GetAsyncKeyState(1) And &HF0000000 Then
+                    If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         ' Only changes state; the idle loop then jumps to EndVideo, which restarts
                         ' the file from the beginning.
                         Playstate = Type_PlayState.Playing
@@ -180,7 +179,7 @@ Public Class Form1
                     Pic_Stopped_PlayFocus.Visible = True
                 End If
                 If LastKeyPressed = False Then
-                    If GetAsyncKeyState(1) And &HF0000000 Then
+                    If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         ' Restart flag 0 resumes the existing stream where it was paused, unlike
                         ' StartVideo, which plays from the start.
                         bs.BASS_ChannelPlay(gamemp3stream, 0)
@@ -197,7 +196,7 @@ Public Class Form1
                     Pic_Stopped_NoFocus.Visible = True
                 End If
                 If LastKeyPressed = False Then
-                    If GetAsyncKeyState(1) And &HF0000000 Then
+                    If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         Playstate = Type_PlayState.Stopped
                     End If
                     LastKeyPressed = True
