@@ -214,7 +214,7 @@ Public Class Form1
         InitializeComponent()
         ' Shell drops arrive as WM_DROPFILES, which this filter catches before the form; the
         ' form's own drag events are empty.
-        Application.AddMessageFilter(CType(Me, IMessageFilter))
+        Application.AddMessageFilter(Me)
         DragAcceptFiles(Me.Handle, True)
 
         If FullsScreen = True Then
