@@ -40,7 +40,7 @@ Public Class Form1
     Public Sub docontrols()
         Dim whatlocat As Integer
 
-        If FullsScreen = True Then Exit Sub
+        If FullScreen = True Then Exit Sub
         MousePosX = Cursor.Position.X
         MousePosy = Cursor.Position.Y
 
@@ -217,7 +217,7 @@ Public Class Form1
         Application.AddMessageFilter(Me)
         DragAcceptFiles(Me.Handle, True)
 
-        If FullsScreen = True Then
+        If FullScreen = True Then
             MinusHeight = 0
             Me.Left = 0
             Me.Top = 0
@@ -240,7 +240,7 @@ Public Class Form1
         End If
         Me.Show()
 
-        If FullsScreen = True Then
+        If FullScreen = True Then
             MinusHeight = 0
             Me.Left = 0
             Me.Top = 0
@@ -366,7 +366,7 @@ EndVideo:
             Loop
 
             'Close at the end when fullscreen
-            If VideoComplete() = 1 And FullsScreen = True Then
+            If VideoComplete() = 1 And FullScreen = True Then
                 Me.Close()
                 g.ReleaseHdc(hdc)
                 Exit Sub
@@ -428,7 +428,7 @@ EndVideo:
             If UBound(CmdArgs) > 0 Then
                 For i = 1 To UBound(CmdArgs)
                     If LCase(CmdArgs(i)) Like "*fullscreen*" Then
-                        FullsScreen = True
+                        FullScreen = True
                     End If
                     If LCase(CmdArgs(i)) Like "*hidemouse*" Then
                         HideMouse = True

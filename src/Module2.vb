@@ -8,7 +8,7 @@ Module Module2
         Dragged
     End Enum
 
-    Public FullsScreen As Boolean = False
+    Public FullScreen As Boolean = False
     Public FixAspect As Boolean = False
 
     Public DisableToolbar As Boolean = False

@@ -37,7 +37,7 @@ Module Player
     ''' </summary>
     Public Function Run(ByVal args() As String, ByVal ParamArray steps() As Func(Of Form1, Boolean)) As String
         ' Module2's state as a new process has it.
-        FullsScreen = False : FixAspect = False : HideMouse = False : HasRan = False : DoOpen = False
+        FullScreen = False : FixAspect = False : HideMouse = False : HasRan = False : DoOpen = False
         MinusHeight = 80 : runningtime = 0 : totalrunningtime = 0 : LastKeyPressed = False
         Playstate = Type_PlayState.Stopped : Filename = Nothing : LastFilename = Nothing
 
