@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of ../shared/JOBS.md, each through Form1.Main as the program starts.
+''' What the player does, each through Form1.Main as the program starts.
 ''' </summary>
 Public Class PlayerTests
 
