@@ -260,8 +260,7 @@ Public Class Form1
         Dim g As Graphics
         Dim myaspect As Double
         Dim tempvar As Integer
-        Dim OP_StartDate As Date
-        Dim OP_EndDate As Date
+        Dim shownTime As Date
 
         Do 'A little loop so we can switch video files
             'Checking for no video and having to open it
@@ -348,19 +347,18 @@ EndVideo:
                 System.Threading.Thread.Sleep(18)
 
                 'Show the running time
-                OP_EndDate = #1/1/2000#
+                shownTime = #1/1/2000#
                 ' runningtime counts 50 ms timer ticks, so dividing by 20 gives seconds; 1300
                 ' ticks is 65 s, shown as 01:05. Only minutes and seconds are shown, so the
                 ' display starts over after 60 minutes.
-                OP_EndDate = DateAdd(DateInterval.Second, runningtime / 20, OP_EndDate)
-                lbltime.Text = Strings.Right("0" & OP_EndDate.Minute.ToString, 2) & ":" & Strings.Right("0" & OP_EndDate.Second.ToString, 2)
+                shownTime = DateAdd(DateInterval.Second, runningtime / 20, shownTime)
+                lbltime.Text = Strings.Right("0" & shownTime.Minute.ToString, 2) & ":" & Strings.Right("0" & shownTime.Second.ToString, 2)
 
                 'Showing the Total Time
                 If HasRan = True Then
-                    OP_StartDate = #1/1/2000#
-                    OP_EndDate = OP_StartDate
-                    OP_EndDate = DateAdd(DateInterval.Second, totalrunningtime / 20, OP_EndDate)
-                    lbltime.Text = lbltime.Text & "/" & Strings.Right("0" & OP_EndDate.Minute.ToString, 2) & ":" & Strings.Right("0" & OP_EndDate.Second.ToString, 2)
+                    shownTime = #1/1/2000#
+                    shownTime = DateAdd(DateInterval.Second, totalrunningtime / 20, shownTime)
+                    lbltime.Text = lbltime.Text & "/" & Strings.Right("0" & shownTime.Minute.ToString, 2) & ":" & Strings.Right("0" & shownTime.Second.ToString, 2)
                 End If
 
             Loop
