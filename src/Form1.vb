@@ -38,7 +38,7 @@ Public Class Form1
         End If
     End Sub
     Public Sub docontrols()
-        Dim whatlocat As Integer
+        Dim buttonUnderMouse As Integer
 
         If FullScreen = True Then Exit Sub
         MousePosX = Cursor.Position.X
@@ -64,19 +64,19 @@ Public Class Form1
         If PicSlider.Left > Me.Width - PicSlider.Width - 1 Then PicSlider.Left = 0
 
         'Mouse controls over button locations
-        whatlocat = 0
+        buttonUnderMouse = 0
         ' Hit test in screen coordinates against the window edges: play/pause is 27–53 px from the
         ' left and 12–40 px above the bottom.
         If MousePosX >= Me.Left + 27 And MousePosX <= Me.Left + 53 Then
             If MousePosy >= Me.Top + Me.Height - 40 And MousePosy <= Me.Top + Me.Height - 12 Then
-                whatlocat = 1
+                buttonUnderMouse = 1
             End If
         End If
 
         ' Stop button: 63–81 px from the left, 14–34 px above the bottom.
         If MousePosX >= Me.Left + 63 And MousePosX <= Me.Left + 81 Then
             If MousePosy >= Me.Top + Me.Height - 34 And MousePosy <= Me.Top + Me.Height - 14 Then
-                whatlocat = 2
+                buttonUnderMouse = 2
             End If
         End If
 
@@ -89,13 +89,13 @@ Public Class Form1
             Pic_Stopped_PlayFocus.Visible = False
             Pic_Playing_NoFocus.Visible = False
 
-            If whatlocat = 0 Then
+            If buttonUnderMouse = 0 Then
                 If DisableToolbar = False Then
                     Pic_Playing_NoFocus.Visible = True
                 End If
             End If
 
-            If whatlocat = 1 Then
+            If buttonUnderMouse = 1 Then
                 If DisableToolbar = False Then
                     Pic_Playing_PauseFocus.Visible = True
                 End If
@@ -114,7 +114,7 @@ Public Class Form1
                 End If
             End If
 
-            If whatlocat = 2 Then
+            If buttonUnderMouse = 2 Then
                 If DisableToolbar = False Then
                     Pic_Playing_StopFocus.Visible = True
                 End If
@@ -138,13 +138,13 @@ Public Class Form1
             Pic_Stopped_NoFocus.Visible = False
             Pic_Stopped_PlayFocus.Visible = False
 
-            If whatlocat = 0 Or whatlocat = 2 Then
+            If buttonUnderMouse = 0 Or buttonUnderMouse = 2 Then
                 If DisableToolbar = False Then
                     Pic_Stopped_NoFocus.Visible = True
                 End If
             End If
 
-            If whatlocat = 1 Then
+            If buttonUnderMouse = 1 Then
                 If DisableToolbar = False Then
                     Pic_Stopped_PlayFocus.Visible = True
                 End If
@@ -168,13 +168,13 @@ Public Class Form1
             Pic_Stopped_NoFocus.Visible = False
             Pic_Stopped_PlayFocus.Visible = False
 
-            If whatlocat = 0 Then
+            If buttonUnderMouse = 0 Then
                 If DisableToolbar = False Then
                     Pic_Stopped_NoFocus.Visible = True
                 End If
             End If
 
-            If whatlocat = 1 Then
+            If buttonUnderMouse = 1 Then
                 If DisableToolbar = False Then
                     Pic_Stopped_PlayFocus.Visible = True
                 End If
@@ -191,7 +191,7 @@ Public Class Form1
                 End If
             End If
 
-            If whatlocat = 2 Then
+            If buttonUnderMouse = 2 Then
                 If DisableToolbar = False Then
                     Pic_Stopped_NoFocus.Visible = True
                 End If
