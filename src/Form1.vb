@@ -259,7 +259,7 @@ Public Class Form1
 
         Dim g As Graphics
         Dim myaspect As Double
-        Dim tempvar As Integer
+        Dim fullHeight As Integer
         Dim shownTime As Date
 
         Do 'A little loop so we can switch video files
@@ -319,9 +319,9 @@ EndVideo:
             If Pic_MNG.Height * myaspect > Me.Width Then
                 Pic_MNG.Width = Me.Width
                 ' Keeps the pre-fit height so the centring uses the full area.
-                tempvar = Pic_MNG.Height
+                fullHeight = Pic_MNG.Height
                 Pic_MNG.Height = Pic_MNG.Width / myaspect
-                Pic_MNG.Top = (tempvar / 2) - (Pic_MNG.Height / 2)
+                Pic_MNG.Top = (fullHeight / 2) - (Pic_MNG.Height / 2)
             Else
                 Pic_MNG.Width = Pic_MNG.Height * myaspect
                 Pic_MNG.Left = (Me.Width / 2) - (Pic_MNG.Width / 2)
@@ -541,9 +541,9 @@ EndVideo:
             'using MinusHeight can get a bit confusing and create the wrong aspect rato
             If Pic_MNG.Height * myaspect > Me.Width Then
                 Pic_MNG.Width = Me.Width
-                Dim tempvar As Integer = Pic_MNG.Height
+                Dim fullHeight As Integer = Pic_MNG.Height
                 Pic_MNG.Height = Pic_MNG.Width / myaspect
-                Pic_MNG.Top = (tempvar / 2) - (Pic_MNG.Height / 2)
+                Pic_MNG.Top = (fullHeight / 2) - (Pic_MNG.Height / 2)
             Else
                 Pic_MNG.Width = Pic_MNG.Height * myaspect
                 Pic_MNG.Left = (Me.Width / 2) - (Pic_MNG.Width / 2)
