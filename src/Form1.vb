@@ -13,7 +13,7 @@ Public Class Form1
     ''' BASS wrapper used for the MP3 soundtrack.
     ''' </summary>
     Private bs As New Bass
-    Private gamemp3stream As Integer
+    Private soundtrackStream As Integer
     ''' <summary>
     ''' Device context of Pic_MNG that frames are drawn into; released after the window closes.
     ''' </summary>
@@ -105,7 +105,7 @@ Public Class Form1
                 If LastKeyPressed = False Then
                     ' The masked value is nonzero only while the left mouse button is held.
                     If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
-                        bs.BASS_ChannelPause(gamemp3stream)
+                        bs.BASS_ChannelPause(soundtrackStream)
                         Playstate = Type_PlayState.Paused
                         PauseVideo()
                     End If
@@ -182,7 +182,7 @@ Public Class Form1
                     If GetAsyncKeyState(VK_LBUTTON) And &HF0000000 Then
                         ' Restart flag 0 resumes the existing stream where it was paused, unlike
                         ' StartVideo, which plays from the start.
-                        bs.BASS_ChannelPlay(gamemp3stream, 0)
+                        bs.BASS_ChannelPlay(soundtrackStream, 0)
                         Playstate = Type_PlayState.Playing
                         PlayVideo()
                     End If
@@ -390,7 +390,7 @@ EndVideo:
             If Playstate = Type_PlayState.Open Or Playstate = Type_PlayState.Dragged Then
             Else
                 Playstate = Type_PlayState.Stopped
-                If IsPlaying = 1 Then StopVideo() : bs.BASS_ChannelStop(gamemp3stream)
+                If IsPlaying = 1 Then StopVideo() : bs.BASS_ChannelStop(soundtrackStream)
             End If
             ' Waits for a state change: Playing restarts, Open stops and shows the dialog again,
             ' Dragged plays the dropped file.
@@ -400,7 +400,7 @@ EndVideo:
                 docontrols()
                 If Playstate = Type_PlayState.Playing Then GoTo EndVideo
                 If Playstate = Type_PlayState.Open Then
-                    If IsPlaying = 1 Then StopVideo() : bs.BASS_ChannelStop(gamemp3stream)
+                    If IsPlaying = 1 Then StopVideo() : bs.BASS_ChannelStop(soundtrackStream)
                     Filename = ""
                     Continue Do
                 End If
@@ -409,7 +409,7 @@ EndVideo:
             End While
             g.ReleaseHdc(hdc)
 
-            bs.BASS_ChannelStop(gamemp3stream)
+            bs.BASS_ChannelStop(soundtrackStream)
             Exit Do
         Loop
     End Sub
@@ -562,15 +562,15 @@ EndVideo:
         PicSlider.Left = 0
         Me.Text = "MNGer - MNG Player - " & Filename
         ' Stops and frees the old stream before its handle is replaced.
-        bs.BASS_ChannelStop(gamemp3stream)
-        bs.BASS_StreamFree(gamemp3stream)
+        bs.BASS_ChannelStop(soundtrackStream)
+        bs.BASS_StreamFree(soundtrackStream)
         If Playstate = Type_PlayState.Playing Then
             ' The soundtrack is the lowercased MNG path with ".mng" replaced by ".mp3";
             ' "C:\Clips\Intro.MNG" plays "c:\clips\intro.mp3". A nonzero restart flag plays from
             ' the beginning.
-            gamemp3stream = bs.BASS_StreamCreateFile(0, Replace(LCase(Filename), ".mng", ".mp3"), 0, 0, Bass.StreamCreateFile.BASS_CREATEFILE_DEFAULT)
-            bs.BASS_ChannelStop(gamemp3stream)
-            bs.BASS_ChannelPlay(gamemp3stream, -1)
+            soundtrackStream = bs.BASS_StreamCreateFile(0, Replace(LCase(Filename), ".mng", ".mp3"), 0, 0, Bass.StreamCreateFile.BASS_CREATEFILE_DEFAULT)
+            bs.BASS_ChannelStop(soundtrackStream)
+            bs.BASS_ChannelPlay(soundtrackStream, -1)
         End If
     End Sub
 
@@ -582,7 +582,7 @@ EndVideo:
         ' The frame loop sees Open and exits; the idle loop then stops video and audio and clears
         ' Filename so the dialog opens.
         DoOpen = True
-        bs.BASS_ChannelStop(gamemp3stream)
+        bs.BASS_ChannelStop(soundtrackStream)
         Playstate = Type_PlayState.Open
     End Sub
 
