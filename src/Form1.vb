@@ -42,7 +42,7 @@ Public Class Form1
 
         If FullScreen = True Then Exit Sub
         MousePosX = Cursor.Position.X
-        MousePosy = Cursor.Position.Y
+        MousePosY = Cursor.Position.Y
 
         If Playstate = Type_PlayState.Playing Then
             ' Until one full play has set totalrunningtime, the length is unknown, so the slider
@@ -68,14 +68,14 @@ Public Class Form1
         ' Hit test in screen coordinates against the window edges: play/pause is 27–53 px from the
         ' left and 12–40 px above the bottom.
         If MousePosX >= Me.Left + 27 And MousePosX <= Me.Left + 53 Then
-            If MousePosy >= Me.Top + Me.Height - 40 And MousePosy <= Me.Top + Me.Height - 12 Then
+            If MousePosY >= Me.Top + Me.Height - 40 And MousePosY <= Me.Top + Me.Height - 12 Then
                 buttonUnderMouse = 1
             End If
         End If
 
         ' Stop button: 63–81 px from the left, 14–34 px above the bottom.
         If MousePosX >= Me.Left + 63 And MousePosX <= Me.Left + 81 Then
-            If MousePosy >= Me.Top + Me.Height - 34 And MousePosy <= Me.Top + Me.Height - 14 Then
+            If MousePosY >= Me.Top + Me.Height - 34 And MousePosY <= Me.Top + Me.Height - 14 Then
                 buttonUnderMouse = 2
             End If
         End If

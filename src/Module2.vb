@@ -19,7 +19,7 @@ Module Module2
 
     Public MinusHeight As Integer = 80
     Public runningtime As Integer
-    Public MousePosX, MousePosy As Integer
+    Public MousePosX, MousePosY As Integer
     Public totalrunningtime As Integer
     Public DoneDrag As Boolean = False
     ''' <summary>
